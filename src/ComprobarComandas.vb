@@ -9,6 +9,20 @@ Partial Public Class ComprobarComandas
     Public numCaracteres_ImpTicket As String
 
     Public idterminal As String
+    Public preciosSalones As Boolean
+
+    ''' <summary>
+    ''' The caller's connection to the restaurant's database, which every job reads.
+    ''' </summary>
+    Public Sub New(conexion As ConexionNet)
+        _cn = conexion
+        conexionFirebird = conexion
+        bd = conexion
+    End Sub
+
+    Public Sub ObtenerTerminal()
+        Terminal = Environment.MachineName
+    End Sub
 
     Public Sub ActualizarTotalesCabecera(NumVentaPD As Long)
         Dim nomtablaLinVenta As String = "LINEAS_PEDIDO_VENTA"
