@@ -50,7 +50,7 @@ Partial Public Class ComprobarComandas
                 ImprimirPedido(codigoPedido, numdecimales, numPedido, numMesa, nombreSalon, numcamarero)
             End If
             'Actualizamos el pedido y ponemos la columna descuadre=3 para indicar que ya se ha imprimido
-            conexionFirebird.Update_BD_Local("Pedidos", "DESCUADRE", "", False, "3" & dtrDatosPedido("CODIGO"), False, "", "", "", -1)
+            conexionFirebird.Update_BD_Local("Pedidos", "DESCUADRE=3", "", False, "WHERE CODIGO=" & dtrDatosPedido("CODIGO"), False, "", "", "", -1)
         End While
         dtrDatosPedido.Close()
 

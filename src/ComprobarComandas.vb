@@ -108,7 +108,7 @@ Partial Public Class ComprobarComandas
 
         ' Only bar lines of this sale with the given keyboard code are read, joined to the header
         ' so the table can be copied into the send.
-        Dim cadenaSELECT As String = "SELECT " & nomtablaCabVenta & ".MESA, " & nomtablaLinVenta & ".ID, " & nomtablaLinVenta & ".CANTIDAD, " & nomtablaLinVenta & ".CantidadEnviada, " & nomtablaLinVenta & ".NOMZONA, " & nomtablaLinVenta & ".EMPLEADO, " & nomtablaLinVenta & ".ESTADO FROM " & nomtablaCabVenta & ", " & nomtablaLinVenta & " WHERE " & campoNumVentaLin & " = " & nomtablaCabVenta & ".NUMVENTA AND " & campoNumVentaLin & " = " & numventa & " AND " & nomtablaLinVenta & ".DEPENDIENTE LIKE '%barra%' AND CODTECLADO = " & codzona
+        Dim cadenaSELECT As String = "SELECT " & nomtablaCabVenta & ".MESA, " & nomtablaLinVenta & ".ID, " & nomtablaLinVenta & ".CANTIDAD, " & nomtablaLinVenta & ".CantidadEnviada, " & nomtablaLinVenta & ".NOMZONA, " & nomtablaLinVenta & ".EMPLEADO, " & nomtablaLinVenta & ".ESTADO FROM " & nomtablaCabVenta & ", " & nomtablaLinVenta & " WHERE " & campoNumVentaLin & " = " & nomtablaCabVenta & ".NUMVENTA AND " & campoNumVentaLin & " = " & numventa & " AND " & nomtablaLinVenta & ".NOMDEPENDIENTE LIKE '%barra%' AND CODTECLADO = " & codzona
         dr_envio = _cn.ConsultaBD_DataTableReader(cadenaSELECT)
 
         While dr_envio.Read
@@ -155,12 +155,12 @@ Partial Public Class ComprobarComandas
         dr_envio.Close()
 
         'Actualizamos cantidades enviadas
-        Dim cadenaActualizarCantidadEnviada As String = "SELECT ID FROM SEGUIMIENTO_ENVIOS_COCINA WHERE NUMVENTA=" & numventa & " AND ID_ENVIO=" & 5 & " ORDER BY ID"
+        Dim cadenaActualizarCantidadEnviada As String = "SELECT ID FROM SEGUIMIENTO_ENVIOS_COCINA WHERE NUMVENTA=" & numventa & " AND ID_ENVIO=" & indiceenviococina & " ORDER BY ID"
 
         dr_envio = _cn.ConsultaBD_DataTableReader(cadenaActualizarCantidadEnviada)
 
         While dr_envio.Read
-            Dim resultadoActualizacionCantidad As Integer = _cn.Update_BD_Local("SEGUIMIENTO_ENVIOS_COCINA", "ENVIADO=" & indiceenviococina & ",", "", False, "WHERE NUMVENTA = " & numventa & " AND ID_ENVIO=" & 5 & " AND ENVIADO IS NULL", False, "", "", "", -1)
+            Dim resultadoActualizacionCantidad As Integer = _cn.Update_BD_Local("SEGUIMIENTO_ENVIOS_COCINA", "ENVIADO=" & indiceenviococina & ",", "", False, "WHERE NUMVENTA = " & numventa & " AND ID_ENVIO=" & indiceenviococina & " AND ENVIADO IS NULL", False, "", "", "", -1)
         End While
         dr_envio.Close()
     End Sub

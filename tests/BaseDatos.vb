@@ -24,4 +24,19 @@ Module BaseDatos
         Return If(dr.Read(), dr(0), Nothing)
     End Function
 
+    ''' <summary>
+    ''' What an action writes to the console, where the ticket stand-in prints.
+    ''' </summary>
+    Function Consola(accion As Action) As String
+        Dim anterior = Console.Out
+        Dim salida As New StringWriter
+        Console.SetOut(salida)
+        Try
+            accion()
+        Finally
+            Console.SetOut(anterior)
+        End Try
+        Return salida.ToString()
+    End Function
+
 End Module
