@@ -62,16 +62,16 @@ Partial Public Class ComprobarComandas
         Dim cliente_comanda_movil As String = ""
 
         ' Only headers in state LC or LCD are processed here.
-        reader = bd.ConsultaBD_DataTableReader("select numventa_c, activo,num_mesa, motivo from factura_temp where activo='LC' or activo='LCD'")
+        reader = bd.ConsultaBD_DataTableReader("select numventa_c, activo,num_mesa, motivo, cliente_comanda, observaciones, cliente, linea, eliminaproductos, comensales, zona_pedida from factura_temp where activo='LC' or activo='LCD'")
 
         While reader.Read
-            Dim activo As Long = IIf(IsDBNull(reader("activo")), 0, reader("activo"))
+            Dim activo As String = IIf(IsDBNull(reader("activo")), "", reader("activo"))
             Dim motivoMovil As String = IIf(IsDBNull(reader("motivo")), "", reader("motivo"))
 
             readerdet = bd.ConsultaBD_DataTableReader("select MAX(linea) as linea from factura_temp_det where cod_empresa=" & Val(reader("numventa_c")))
             Dim max_linea_det_num As Long = 1
 
-            If readerdet.Read Then
+            If readerdet.Read AndAlso Not IsDBNull(readerdet("linea")) Then
 
                 'obtener datos
                 Dim num_mesa As String = "num_mesa='" & TextoConsulta(reader("num_mesa")) & "'"
@@ -84,7 +84,7 @@ Partial Public Class ComprobarComandas
                 num_mesa = num_mesa & ", observaciones='" & TextoConsulta(reader("observaciones")) & "'"
 
                 'actualizar las cabeceras
-                Dim resUpdate As Integer = bd.Update_BD_Local("factura_temp", num_mesa, "", False, " numventa_c='" & TextoConsulta(reader("numventa_c")), False, "", "", "", -1)
+                Dim resUpdate As Integer = bd.Update_BD_Local("factura_temp", num_mesa, "", False, " numventa_c='" & TextoConsulta(reader("numventa_c")) & "'", False, "", "", "", -1)
                 ' The task is marked with terminal OTROPC and estado 1 in both branches, right
                 ' after the header is written.
                 Dim resGrabacion As Integer = bd.GrabacionBD("UPDATE tareastemp SET terminal='OTROPC', estado = 1 WHERE numventat_c= " & Val(reader("numventa_c")))
@@ -136,7 +136,7 @@ Partial Public Class ComprobarComandas
 
             readerdet.Close()
 
-            If activo = -1 Then lista_numVentasTemporales.Add(max_linea_det_num)
+            If activo = "LCD" Then lista_numVentasTemporales.Add(max_linea_det_num)
         End While
 
         reader.Close()
@@ -152,7 +152,7 @@ Partial Public Class ComprobarComandas
             ActualizarTotalesCabecera(comanda)
 
             Dim resUpdate As Integer = bd.Update_BD_Local("uso_mesas", "ESTADO='OC', COMANDA = '" + CStr(comanda) + "'",
-            "", False, "WHERE MESA=", False, "", "", "", -1)
+            "", False, "WHERE MESA=" & mesa_comanda_movil, False, "", "", "", -1)
         End If
 
         ' Temporary sales are removed only after the reader has been closed, so the deletes never

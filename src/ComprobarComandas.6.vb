@@ -66,7 +66,7 @@ Partial Public Class ComprobarComandas
         consulta = SELECT_ & NUMFACTURA & FROM & CABECERA_FACTURA_TEMP & WHERE & NUMMESA & SEPARADOR_VALOR & mesa
         dr = bd.ConsultaBD_DataTableReader(consulta)
         If dr.Read Then
-            numventa = dr(NOMBRE_IDENTIFICADOR)
+            numventa = dr(NUMFACTURA)
         End If
         Return numventa
     End Function
