@@ -8,7 +8,7 @@ Public Class ComprobarComandas
     ''' </summary>
     Public Sub AnularDetalle_Factura_Temp(ByVal bd As ConexionNet, NumFactura As Long, Optional codigo As Long = -1, Optional codEmp As Long = -1, Optional linea As Integer = -1)
         Dim salir As String
-        Dim sql As String = "select servido, relacionComanda, numComanda, fechahora, cantidad, cod, Codemp, comentarios, linea from facturasdetemp where numfactura =" & NumFactura
+        Dim sql As String = "select servido, relacionComanda, numComanda, fechahora, cantidad, cod, Codemp, comentarios, linea, precio, numfactura, impreso, camarero, mesa, descripcion, Identificador from facturasdetemp where numfactura =" & NumFactura
         ' codEmp and linea are used only together with codigo. With the default -1, no line filter
         ' is added.
         If codigo > -1 Then
@@ -39,7 +39,7 @@ Public Class ComprobarComandas
             salir &= "Sincronizado='0'"
 
             ' Each row is only queued here with Sincronizado='0'. The sync step applies it later.
-            bd.Insert_BD_Local("ScriptDatosPorSincronizar", salir, "", False, "")
+            bd.Insert_BD_Local("ScriptDatosPorSincronizar", "Script='" & TextoSql(salir) & "'", "", False, "")
         End While
 
         dr.Close()

@@ -29,7 +29,7 @@ Partial Public Class ComprobarComandas
             consulta &= CANCELADO & SEPARADOR_VALOR & IIf(IsDBNull(dr(CANCELADO)), 0, dr(CANCELADO)) & SEPARADOR_CAMPOS
             consulta &= FECHA_VENTA & SEPARADOR_VALOR & Date.Now.ToShortTimeString & SEPARADOR_CAMPOS
             consulta &= TOTAL_FACTURA & SEPARADOR_VALOR & dr(TOTAL_FACTURA) & SEPARADOR_CAMPOS
-            consulta &= DIVISION & SEPARADOR_CAMPOS
+            consulta &= DIVISION & SEPARADOR_VALOR & dr(DIVISION) & SEPARADOR_CAMPOS
 
             consulta &= NOMBRECLIENTE & SEPARADOR_VALOR & dr(NOMBRECLIENTE) & SEPARADOR_CAMPOS
             consulta &= CANTIDADENTREGADOCUENTA & SEPARADOR_VALOR & dr(CANTIDADENTREGADOCUENTA) & SEPARADOR_CAMPOS
@@ -41,8 +41,8 @@ Partial Public Class ComprobarComandas
             consulta &= CERRADO & SEPARADOR_VALOR & dr(CERRADO) & SEPARADOR_CAMPOS
             consulta &= FINANCIACION_RRPP & SEPARADOR_VALOR & IIf(dr(FINANCIACION_RRPP) = -1, -1, 0) & SEPARADOR_CAMPOS
             consulta &= FECHA_FINANCIAR & SEPARADOR_VALOR & dr(FECHA_FINANCIAR) & SEPARADOR_CAMPOS
-            consulta &= NOMBRETARJETA & Comillas_Campos
-            consulta &= IDENTIFICADOR & SEPARADOR_CAMPOS
+            consulta &= NOMBRETARJETA & SEPARADOR_VALOR & dr(NOMBRETARJETA) & Comillas_Campos
+            consulta &= NOMBRE_IDENTIFICADOR & SEPARADOR_VALOR & identificador & SEPARADOR_CAMPOS
             consulta &= OBSERVACIONES & SEPARADOR_VALOR & IIf(IsDBNull(dr(OBSERVACIONES)), "", dr(OBSERVACIONES)) & SEPARADOR_CAMPOS
 
             bd.Insert_BD_Local(CABECERA_FACTURA_TEMP_ANULADOS, consulta, "", False, "")
