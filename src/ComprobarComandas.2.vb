@@ -40,7 +40,7 @@ Partial Public Class ComprobarComandas
         While dtrDatosPedido.Read
             Dim codigoPedido As String = dtrDatosPedido("CODIGO")
             Dim numPedido As String = dtrDatosPedido("NUMPEDIDO")
-            Dim numMesa As String = ObtenerNumMesaXCodigo(numPedido)
+            Dim numMesa As String = ObtenerNumMesaXCodigo(codigoPedido)
             Dim nombreSalon As String = ObtenerNomSalonXCodigo(dtrDatosPedido("CODIGOSALON"))
             Dim numcamarero As String = dtrDatosPedido("CAMARERO")
 

@@ -22,6 +22,7 @@ Public Class CocinaTests
 
         Assert.Single(tickets)
         Assert.Contains("Cocina", tickets(0))
+        Assert.Contains("Mesa 4 4 |", tickets(0))
         Assert.Equal(1L, Valor(cn, "SELECT COUNT(*) FROM ENVIO_COCINA WHERE NUMVENTA = 10"))
         Assert.Equal(1L, Valor(cn, "SELECT COUNT(*) FROM SEGUIMIENTO_ENVIOS_COCINA"))
         Assert.Equal(3.0, Valor(cn, "SELECT CANTIDAD_ENVIADA FROM SEGUIMIENTO_ENVIOS_COCINA WHERE ID_LINEA = 2 AND ENVIADO IS NOT NULL"))
