@@ -17,7 +17,7 @@ Partial Public Class ComprobarComandas
             If preciosSalones = True Then
                 Dim precioSalon As Double = ObtenerPrecioSalon(DataTableReader.Item("codart"), codSalon)
                 If precioSalon > -1 Then
-                    sql = "SELECT * FROM articulo WHERE codart = '" & precioSalon.ToString.Replace("'", "''") & "' and numvta = " & numTicket & " and Codart='" & DataTableReader.Item("codart").ToString.Replace("'", "''") & "'"
+                    sql = "SELECT * FROM articulo WHERE codart = '" & DataTableReader.Item("codart").ToString.Replace("'", "''") & "' and numvta = " & numTicket & " and Codart='" & DataTableReader.Item("codart").ToString.Replace("'", "''") & "'"
                 End If
             End If
             tableReaderTemp = bd.ConsultaBD_DataTableReader(sql)
@@ -70,7 +70,7 @@ Partial Public Class ComprobarComandas
             Else
                 'realizar insert
                 Dim sSQLInsert As String = ""
-                sSQLInsert = "codart = " & DataTableReader.Item("codart") & ", "
+                sSQLInsert = "codart = '" & TextoConsulta(DataTableReader.Item("codart")) & "', "
                 sSQLInsert = sSQLInsert & " Tipo = " & DataTableReader.Item("Tipo") & ", "
                 If preciosSalones = True Then
                     Dim precioSalon As Double = ObtenerPrecioSalon(DataTableReader.Item("codart"), codSalon)
@@ -84,7 +84,7 @@ Partial Public Class ComprobarComandas
                         'ImporteImpuesto
                         sSQLInsert = sSQLInsert & " importeimpuesto = " & DataTableReader.Item("importeimpuesto") & ", "
                         'PrecioConImpuesto
-                        sSQLInsert = sSQLInsert & " precioconimpuesto =  " & DataTableReader.Item("codart") & ", "
+                        sSQLInsert = sSQLInsert & " precioconimpuesto =  " & DataTableReader.Item("precioconimpuesto") & ", "
                     Else
                         Dim cantidad As Double = IIf(IsDBNull(DataTableReader.Item("total")), 0, DataTableReader.Item("total"))
                         Dim impuesto As Double = ObtenerValorImpuesto(impuestoIncluido, precioSalon * cantidad, DataTableReader.Item("tasaImpuesto"))
@@ -106,14 +106,14 @@ Partial Public Class ComprobarComandas
                     'ImporteImpuesto
                     sSQLInsert = sSQLInsert & " importeimpuesto = " & DataTableReader.Item("importeimpuesto") & ", "
                     'PrecioConImpuesto
-                    sSQLInsert = sSQLInsert & " precioconimpuesto =  " & DataTableReader.Item("codart") & ", "
+                    sSQLInsert = sSQLInsert & " precioconimpuesto =  " & DataTableReader.Item("precioconimpuesto") & ", "
                 End If
 
                 'CodVtaCab
                 sSQLInsert = sSQLInsert & "Codvtacab=" & numTicket & ", "
                 'CodVta
                 sSQLInsert = sSQLInsert & " CodVta = " & DataTableReader.Item("CodVta") & ", "
-                sSQLInsert = sSQLInsert & " termina = " & DataTableReader.Item("termina") & ", "
+                sSQLInsert = sSQLInsert & " termina = '" & TextoConsulta(DataTableReader.Item("termina")) & "', "
                 'CodFpago
                 sSQLInsert = sSQLInsert & " CodFpago = " & DataTableReader.Item("CodFpago") & ", "
                 'Total
@@ -121,17 +121,17 @@ Partial Public Class ComprobarComandas
                 'TasaImpuesto
                 sSQLInsert = sSQLInsert & " tasaImpuesto = " & DataTableReader.Item("tasaImpuesto") & ", "
                 'detalle
-                sSQLInsert = sSQLInsert & " detalle = " & DataTableReader.Item("detalle") & ", "
+                sSQLInsert = sSQLInsert & " detalle = '" & TextoConsulta(DataTableReader.Item("detalle")) & "', "
                 'codtar
                 sSQLInsert = sSQLInsert & " codtar = " & DataTableReader.Item("codtar") & ", "
                 'nomtar
-                sSQLInsert = sSQLInsert & " nomtar = " & DataTableReader.Item("nomtar") & ", "
+                sSQLInsert = sSQLInsert & " nomtar = '" & TextoConsulta(DataTableReader.Item("nomtar")) & "', "
                 'nombreImpuesto
-                sSQLInsert = sSQLInsert & " nombreImpuesto = " & DataTableReader.Item("nombreImpuesto") & ", "
+                sSQLInsert = sSQLInsert & " nombreImpuesto = '" & TextoConsulta(DataTableReader.Item("nombreImpuesto")) & "', "
                 'grams
                 sSQLInsert = sSQLInsert & " grams = " & DataTableReader.Item("grams") & ", "
                 'Usuario
-                sSQLInsert = sSQLInsert & " Usuario = " & DataTableReader.Item("Usuario") & ", "
+                sSQLInsert = sSQLInsert & " Usuario = '" & TextoConsulta(DataTableReader.Item("Usuario")) & "', "
                 'controlEditar
                 sSQLInsert = sSQLInsert & " controlEditar = " & DataTableReader.Item("controlEditar") & ", "
                 'nuevoEditado
