@@ -77,8 +77,7 @@ Partial Public Class ComprobarComandas
                 Dim num_mesa As String = "num_mesa='" & TextoConsulta(reader("num_mesa")) & "'"
                 num_mesa = num_mesa & ", cliente='" & TextoConsulta(reader("cliente_comanda")) & "'"
                 num_mesa = num_mesa + ", fechafactura='" + DateTime.Now.ToShortDateString + "'"
-                ' "hh" is a 12-hour clock with no AM/PM marker, so 15:05:00 is stored as 03:05:00.
-                num_mesa = num_mesa + ", horafactura='" + Format(DateTime.Now, "hh:mm:ss") + "'"
+                num_mesa = num_mesa + ", horafactura='" + Format(DateTime.Now, "HH:mm:ss") + "'"
                 num_mesa = num_mesa + ",autorizacion='',fechaautorizacion=''"
                 num_mesa = num_mesa + ", activo = 'SI'"
                 num_mesa = num_mesa & ", observaciones='" & TextoConsulta(reader("observaciones")) & "'"
@@ -109,7 +108,7 @@ Partial Public Class ComprobarComandas
                 num_mesa = num_mesa & ", num_mesa='" & TextoConsulta(reader("num_mesa")) & "'"
                 num_mesa = num_mesa + ", autorizacion=''"
                 num_mesa = num_mesa + ", fechaautorizacion=''"
-                num_mesa = num_mesa + ", horafactura='" + Format(DateTime.Now, "hh:mm:ss") + "'"
+                num_mesa = num_mesa + ", horafactura='" + Format(DateTime.Now, "HH:mm:ss") + "'"
                 num_mesa = num_mesa & ", comensales='" & TextoConsulta(reader("comensales")) & "'"
                 num_mesa = num_mesa & ", eliminaproductos='" & TextoConsulta(reader("eliminaproductos")) & "'"
                 num_mesa = num_mesa + ", terminal='" + TextoConsulta(Terminal) + "'"
