@@ -68,12 +68,12 @@ Partial Public Class ComprobarComandas
         If dr.Read Then
             numventa = dr(NUMFACTURA)
         End If
+        dr.Close()
         Return numventa
     End Function
 
     Public Function ObtenerNumVenta() As Long
         Dim IDCABECERA As Long = 1
-        On Error Resume Next
         Dim consulta As String
         Dim drCabeceras As DataTableReader
         consulta = SELECT_MAX_CABECERA_FACTURA_TEMP
@@ -87,7 +87,6 @@ Partial Public Class ComprobarComandas
             End If
         End If
         drCabeceras.Close()
-        On Error GoTo 0
         Return IDCABECERA
 
     End Function
