@@ -27,7 +27,7 @@ Public Class ComprobarComandas
             salir = salir & "numfactura='" & dr("numfactura") & "', "
             salir = salir & "servido='" & IIf(dr("servido") = -1, -1, 0) & "', "
             salir = salir & "impreso='" & IIf(dr("impreso") = -1, -1, 0) & "', "
-            salir = salir & "comentarios='" & IIf(IsDBNull(dr("comentarios")), "''", TextoSql(dr("comentarios"))) & "', "
+            salir = salir & "comentarios='" & IIf(IsDBNull(dr("comentarios")), "", TextoSql(dr("comentarios"))) & "', "
             salir = salir & "camarero='" & TextoSql(dr("camarero")) & "', "
             salir = salir & "mesa='" & TextoSql(dr("mesa")) & "', "
             salir = salir & "descripcion='" & TextoSql(dr("descripcion")) & "', "
