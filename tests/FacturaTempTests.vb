@@ -17,6 +17,7 @@ Public Class FacturaTempTests
         Call New ComprobarComandas(cn).ActualizarCabeceraFacturaTemp()
 
         Assert.Equal(1L, Valor(cn, "SELECT COUNT(*) FROM factura_temp WHERE numventa_c = 20 AND activo = 'SI' AND fechafactura <> '' AND horafactura <> '' AND observaciones = 'sin sal, por favor'"))
+        Assert.StartsWith(Now.ToString("HH:"), CStr(Valor(cn, "SELECT horafactura FROM factura_temp WHERE numventa_c = 20")))
         Assert.Equal(1L, Valor(cn, "SELECT COUNT(*) FROM tareastemp WHERE numventat_c = 20 AND terminal = 'OTROPC' AND estado = 1"))
         Assert.Equal(1L, Valor(cn, "SELECT COUNT(*) FROM factura_temp WHERE numventa_c = 21 AND origen = 'MOVIL' AND activo = 'SI' AND terminal = '" & Environment.MachineName & "'"))
         Assert.Equal("8/Marta", CStr(Valor(cn, "SELECT NombreMesa FROM CabeceraFacturaTemp WHERE NumMesa = 22")))
@@ -36,8 +37,8 @@ Public Class FacturaTempTests
         cn.GrabacionBD("INSERT INTO CabeceraFacturaTemp (NumFactura, NumMesa) VALUES (300, 30);
             INSERT INTO articulos (codigo, zona) VALUES (5, 3), (6, 2);
             INSERT INTO descompo (codigo, cod_empo, precio) VALUES (5, 1, 4), (6, 2, 9);
-            INSERT INTO detallefacturatemp (Codvtacab, codart, Tipo, preciouni, importeimpuesto, total, tasaImpuesto, CodVta, termina, detalle) VALUES
-                (30, '5', 1, 10, 1.5, 2, 21, 1, 'T1', 'Caña, sin hielo'), (30, '6', 1, 10, 1.5, 2, 21, 2, 'T1', '')")
+            INSERT INTO detallefacturatemp (Codvtacab, codart, Tipo, preciouni, importeimpuesto, precioconimpuesto, total, tasaImpuesto, CodVta, termina, detalle) VALUES
+                (30, '5', 1, 10, 1.5, 12.1, 2, 21, 1, 'T1', 'Caña d''Or, sin hielo'), (30, '6', 1, 10, 1.5, 12.1, 2, 21, 2, 'T1', '')")
         Return cn
     End Function
 
@@ -50,20 +51,33 @@ Public Class FacturaTempTests
         Assert.Equal(2L, Valor(cn, "SELECT COUNT(*) FROM detallefacturatemp WHERE Codvtacab = 300"))
         Assert.Equal(3L, Valor(cn, "SELECT zona FROM detallefacturatemp WHERE Codvtacab = 300 AND codart = '5'"))
         Assert.Equal(10.0, Valor(cn, "SELECT preciouni FROM detallefacturatemp WHERE Codvtacab = 300 AND codart = '5'"))
-        Assert.Equal("Caña, sin hielo", CStr(Valor(cn, "SELECT detalle FROM detallefacturatemp WHERE Codvtacab = 300 AND codart = '5'")))
+        Assert.Equal(12.1, Valor(cn, "SELECT precioconimpuesto FROM detallefacturatemp WHERE Codvtacab = 300 AND codart = '6'"))
+        Assert.Equal("Caña d'Or, sin hielo", CStr(Valor(cn, "SELECT detalle FROM detallefacturatemp WHERE Codvtacab = 300 AND codart = '5'")))
     End Sub
 
     <Fact>
     Sub ActualizarDetalleFacturaTemp_ConPreciosDeSalon_TomaElPrecioDelSalon_OElDeLaLinea()
         Dim cn = BaseConMesa()
+        ' Article 5 is already on the bill, so its line is updated, not added again.
+        cn.GrabacionBD("INSERT INTO articulo (codart, numvta) VALUES ('5', 300); INSERT INTO detallefacturatemp (Codvtacab, codart) VALUES (300, '5')")
         Dim comandas As New ComprobarComandas(cn) With {.preciosSalones = True}
 
         comandas.ActualizarDetalleFacturaTemp(30, 1, True)
 
         Assert.Equal(8.0, Valor(cn, "SELECT preciouni FROM detallefacturatemp WHERE Codvtacab = 300 AND codart = '5'"))
+        Assert.Equal(1L, Valor(cn, "SELECT COUNT(*) FROM detallefacturatemp WHERE Codvtacab = 300 AND codart = '5'"))
         Assert.Equal(1.388, Valor(cn, "SELECT importeimpuesto FROM detallefacturatemp WHERE Codvtacab = 300 AND codart = '5'"))
         Assert.Equal(10.0, Valor(cn, "SELECT preciouni FROM detallefacturatemp WHERE Codvtacab = 300 AND codart = '6'"))
         Assert.Equal(1.5, Valor(cn, "SELECT importeimpuesto FROM detallefacturatemp WHERE Codvtacab = 300 AND codart = '6'"))
+        Assert.Equal(12.1, Valor(cn, "SELECT precioconimpuesto FROM detallefacturatemp WHERE Codvtacab = 300 AND codart = '6'"))
+    End Sub
+
+    <Fact>
+    Sub ObtenerNumVenta_SiLaConsultaFalla_LanzaElErrorEnVezDeDarElUno()
+        Dim cn = NuevaBaseDatos()
+        cn.GrabacionBD("DROP TABLE CabeceraFacturaTemp")
+
+        Assert.ThrowsAny(Of Exception)(Function() New ComprobarComandas(cn).ObtenerNumVenta())
     End Sub
 
     <Fact>
