@@ -1,6 +1,5 @@
 Imports UtilidadesNet
 Imports System.Data
-Imports DisenoTicket
 
 
 Partial Public Class ComprobarComandas

@@ -1,9 +1,3 @@
-Imports UtilidadesNet
-Imports System.Net.Mail
-Imports System.Security.Cryptography
-Imports DisenoTicket
-Imports System.IO.Ports
-
 Partial Public Class ComprobarComandas
 
 

@@ -1,9 +1,6 @@
 #Region "Imports"
 
 Imports UtilidadesNet
-Imports System.Windows.Forms
-Imports System.Security.Policy
-Imports System.Net.Mime.MediaTypeNames
 #End Region
 
 Partial Public Class ComprobarComandas
