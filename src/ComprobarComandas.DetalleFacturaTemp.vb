@@ -56,10 +56,10 @@ Partial Public Class ComprobarComandas
                     strUpdate = strUpdate & " importeimpuesto = " & IIf(IsDBNull(DataTableReader.Item("importeimpuesto")), 0, DataTableReader.Item("importeimpuesto")) & ", "
                 End If
 
-                Dim resultUpdate = bd.Update_BD_Local("detallefacturatemp", strUpdate, "", False, "Codvtacab=" & numTicket & " and Codart='" & DataTableReader.Item("codart").ToString.Replace("'", "''") & "'", False, "", "", "", -1)
+                bd.Update_BD_Local("detallefacturatemp", strUpdate, "", False, "Codvtacab=" & numTicket & " and Codart='" & DataTableReader.Item("codart").ToString.Replace("'", "''") & "'", False, "", "", "", -1)
 
                 'Update a la base de datos remota
-                Dim resultActualizado As Integer = bd.GrabacionBD("UPDATE detallefacturatemp SET termina='" & DataTableReader.Item("termina").ToString.Replace("'", "''") & "' where Codvtacab=" & DataTableReader.Item("Codvtacab") & " and Codart='" & DataTableReader.Item("codart").ToString.Replace("'", "''") & "'")
+                bd.GrabacionBD("UPDATE detallefacturatemp SET termina='" & DataTableReader.Item("termina").ToString.Replace("'", "''") & "' where Codvtacab=" & DataTableReader.Item("Codvtacab") & " and Codart='" & DataTableReader.Item("codart").ToString.Replace("'", "''") & "'")
 
             Else
                 'realizar insert
@@ -134,7 +134,7 @@ Partial Public Class ComprobarComandas
                 sSQLInsert = sSQLInsert & " zona = " & obtenerZonaXcodigo(DataTableReader.Item("codart")) & ", "
                 bd.Insert_BD_Local("detallefacturatemp", sSQLInsert, "", False, "")
 
-                Dim resultActualizado As Integer = bd.GrabacionBD("UPDATE detallefacturatemp SET termina='" & DataTableReader.Item("termina").ToString.Replace("'", "''") & "' where Codvtacab=" & DataTableReader.Item("Codvtacab") & " and Codart='" & DataTableReader.Item("codart").ToString.Replace("'", "''") & "'")
+                bd.GrabacionBD("UPDATE detallefacturatemp SET termina='" & DataTableReader.Item("termina").ToString.Replace("'", "''") & "' where Codvtacab=" & DataTableReader.Item("Codvtacab") & " and Codart='" & DataTableReader.Item("codart").ToString.Replace("'", "''") & "'")
             End If
             tableReaderTemp.Close()
         Loop

@@ -83,10 +83,10 @@ Partial Public Class ComprobarComandas
                 num_mesa = num_mesa & ", observaciones='" & TextoConsulta(reader("observaciones")) & "'"
 
                 'actualizar las cabeceras
-                Dim resUpdate As Integer = bd.Update_BD_Local("factura_temp", num_mesa, "", False, " numventa_c='" & TextoConsulta(reader("numventa_c")) & "'", False, "", "", "", -1)
+                bd.Update_BD_Local("factura_temp", num_mesa, "", False, " numventa_c='" & TextoConsulta(reader("numventa_c")) & "'", False, "", "", "", -1)
                 ' The task is marked with terminal OTROPC and estado 1 in both branches, right
                 ' after the header is written.
-                Dim resGrabacion As Integer = bd.GrabacionBD("UPDATE tareastemp SET terminal='OTROPC', estado = 1 WHERE numventat_c= " & Val(reader("numventa_c")))
+                bd.GrabacionBD("UPDATE tareastemp SET terminal='OTROPC', estado = 1 WHERE numventat_c= " & Val(reader("numventa_c")))
 
                 'sucesivas
                 max_linea_det_num = readerdet("linea")
@@ -150,7 +150,7 @@ Partial Public Class ComprobarComandas
             Dim comanda As Long = obtenernumventaCabecera(mesa_comanda_movil)
             ActualizarTotalesCabecera(comanda)
 
-            Dim resUpdate As Integer = bd.Update_BD_Local("uso_mesas", "ESTADO='OC', COMANDA = '" + CStr(comanda) + "'",
+            bd.Update_BD_Local("uso_mesas", "ESTADO='OC', COMANDA = '" + CStr(comanda) + "'",
             "", False, "WHERE MESA=" & mesa_comanda_movil, False, "", "", "", -1)
         End If
 
@@ -182,10 +182,10 @@ Partial Public Class ComprobarComandas
     ''' </summary>
     Public Sub BorrarEnviosAcocina(bd As ConexionNet, numVenta As Long)
         Dim delete_comanda2 As String = "DELETE FROM cocina_lineasVendidas where numventatemp2=" & numVenta
-        Dim resultado As Integer = bd.GrabacionBD(delete_comanda2)
+        bd.GrabacionBD(delete_comanda2)
 
         delete_comanda2 = "DELETE FROM cocina_lineasEliminadas where numventatemp2=" & numVenta
-        resultado = bd.GrabacionBD(delete_comanda2)
+        bd.GrabacionBD(delete_comanda2)
 
 
         delete_comanda2 = "DELETE FROM cocina_lineasEditadas where numventatemp2=" & numVenta
@@ -194,7 +194,7 @@ Partial Public Class ComprobarComandas
 
 
     Public Sub BorrarCabecera_Factura_Temp(bd As ConexionNet, numVenta As Long)
-        Dim resDelete As Integer = bd.GrabacionBD("DELETE FROM factura_temp WHERE numventa_c = " & numVenta)
+        bd.GrabacionBD("DELETE FROM factura_temp WHERE numventa_c = " & numVenta)
     End Sub
 
     Public Sub BorrarDetalle_Factura_Temp(bd As ConexionNet, numVenta As Long, _
@@ -208,11 +208,11 @@ Partial Public Class ComprobarComandas
             ' deleted.
             If borratodo = False Then
                 resDelete = resDelete + " AND codigo = " + CStr(codigo) + " AND cod_empo = " + CStr(codEmp) + " AND linea = " + CStr(linea)
-                Dim nada2 As Integer = bd.GrabacionBD("DELETE FROM factura_temp_det_alm WHERE cod_empresa = " & numVenta & " AND codigo = " & codigo)
+                bd.GrabacionBD("DELETE FROM factura_temp_det_alm WHERE cod_empresa = " & numVenta & " AND codigo = " & codigo)
             End If
 
         End If
-        Dim nada As Integer = bd.GrabacionBD(resDelete)
+        bd.GrabacionBD(resDelete)
 
     End Sub
 

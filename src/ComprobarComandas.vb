@@ -57,7 +57,7 @@ Partial Public Class ComprobarComandas
             strvalores = strvalores & "TOTDUAL2 =" & 0 & ","
             strvalores = strvalores & "TOTDUAL3 =" & 0 & ","
 
-            Dim guardar As Integer = _cn.Update_BD_Local("PEDIDOS_VENTAS", strvalores, "", False, "WHERE NUMVENTA = " & NumVentaPD, False, "", "", "", -1)
+            _cn.Update_BD_Local("PEDIDOS_VENTAS", strvalores, "", False, "WHERE NUMVENTA = " & NumVentaPD, False, "", "", "", -1)
 
         End If
 
@@ -94,7 +94,6 @@ Partial Public Class ComprobarComandas
     End Sub
 
     Public Sub EnvioVisorCocina(numventa As Long, codzona As Long, nomzona As String)
-        Dim nomtablaPedido As String = "PEDIDOS_VENTAS"
         Dim nomtablaLinVenta As String = "LINEAS_PEDIDO_VENTA"
         Dim campoNumVentaLin As String = "LINEAS_PEDIDO_VENTA.NUMVENTA"
         Dim nomtablaCabVenta As String = "PEDIDOS_VENTAS"
@@ -103,8 +102,7 @@ Partial Public Class ComprobarComandas
         Dim indice As Integer = 0
 
         '''Recoge todos los pendientes de enviar a cocina
-        Dim indiceenviococina As Integer = 1
-        indiceenviococina = obtenerIdEnvioCocina(numventa)
+        Dim indiceenviococina As Integer = obtenerIdEnvioCocina(numventa)
 
         ' Only bar lines of this sale with the given keyboard code are read, joined to the header
         ' so the table can be copied into the send.
@@ -144,11 +142,10 @@ Partial Public Class ComprobarComandas
                 ' call for the same zone then finds nothing pending, which is why ImprimirPedido
                 ' can call this once per bar line without duplicating sends.
                 _cn.Update_BD_Local("LINEAS_PEDIDO_VENTA", "CantidadEnviada = " & dr_envio.Item("CANTIDAD") & ",", "", False, "WHERE NUMVENTA=" & numventa & " AND ID='" & dr_envio.Item("ID") & "'", False, "", "", "", -1)
-                Dim envio As Integer
                 ' The tracking row stores only the delta (res), not the total. Zone names have
                 ' single quotes doubled because they are spliced into the SQL text.
                 Dim insertcantidadenviada As String = "INSERT INTO SEGUIMIENTO_ENVIOS_COCINA (ID_ENVIO,NOMZONA_LINEA,NOMZONA,CANTIDAD_ENVIADA,NUMVENTA,ID_LINEA,CODZONA) VALUES (" & indiceenviococina & ",'" & Replace(lineaZona, "'", "''") & "','" & Replace(nomzona, "'", "''") & "'," & res & "," & numventa & "," & dr_envio.Item("ID") & "," & codzona & ")"
-                envio = _cn.GrabacionBD(insertcantidadenviada)
+                _cn.GrabacionBD(insertcantidadenviada)
                 indice = indice + 1
             End If
         End While
@@ -160,7 +157,7 @@ Partial Public Class ComprobarComandas
         dr_envio = _cn.ConsultaBD_DataTableReader(cadenaActualizarCantidadEnviada)
 
         While dr_envio.Read
-            Dim resultadoActualizacionCantidad As Integer = _cn.Update_BD_Local("SEGUIMIENTO_ENVIOS_COCINA", "ENVIADO=" & indiceenviococina & ",", "", False, "WHERE NUMVENTA = " & numventa & " AND ID_ENVIO=" & indiceenviococina & " AND ENVIADO IS NULL", False, "", "", "", -1)
+            _cn.Update_BD_Local("SEGUIMIENTO_ENVIOS_COCINA", "ENVIADO=" & indiceenviococina & ",", "", False, "WHERE NUMVENTA = " & numventa & " AND ID_ENVIO=" & indiceenviococina & " AND ENVIADO IS NULL", False, "", "", "", -1)
         End While
         dr_envio.Close()
     End Sub
