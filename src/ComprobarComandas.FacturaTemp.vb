@@ -42,8 +42,8 @@ Partial Public Class ComprobarComandas
         ' -1 is returned both when the article has no row for this salon and when its price is
         ' null.
         Dim precio As Double = -1
-        Dim codarticulo As String = "select precio as total from descompo where codigo=" & Val(cod) & " AND cod_empo=" & Val(salon)
-        Dim readerart As DataTableReader = bd.ConsultaBD_DataTableReader(codarticulo)
+        Dim sqlPrecio As String = "select precio as total from descompo where codigo=" & Val(cod) & " AND cod_empo=" & Val(salon)
+        Dim readerart As DataTableReader = bd.ConsultaBD_DataTableReader(sqlPrecio)
 
         If readerart.Read Then
             precio = IIf(IsDBNull(readerart("total")), -1, readerart("total"))
@@ -74,16 +74,16 @@ Partial Public Class ComprobarComandas
             If readerdet.Read AndAlso Not IsDBNull(readerdet("linea")) Then
 
                 'obtener datos
-                Dim num_mesa As String = "num_mesa='" & TextoConsulta(reader("num_mesa")) & "'"
-                num_mesa = num_mesa & ", cliente='" & TextoConsulta(reader("cliente_comanda")) & "'"
-                num_mesa = num_mesa + ", fechafactura='" + DateTime.Now.ToShortDateString + "'"
-                num_mesa = num_mesa + ", horafactura='" + Format(DateTime.Now, "HH:mm:ss") + "'"
-                num_mesa = num_mesa + ",autorizacion='',fechaautorizacion=''"
-                num_mesa = num_mesa + ", activo = 'SI'"
-                num_mesa = num_mesa & ", observaciones='" & TextoConsulta(reader("observaciones")) & "'"
+                Dim valoresCabecera As String = "num_mesa='" & TextoConsulta(reader("num_mesa")) & "'"
+                valoresCabecera = valoresCabecera & ", cliente='" & TextoConsulta(reader("cliente_comanda")) & "'"
+                valoresCabecera = valoresCabecera + ", fechafactura='" + DateTime.Now.ToShortDateString + "'"
+                valoresCabecera = valoresCabecera + ", horafactura='" + Format(DateTime.Now, "HH:mm:ss") + "'"
+                valoresCabecera = valoresCabecera + ",autorizacion='',fechaautorizacion=''"
+                valoresCabecera = valoresCabecera + ", activo = 'SI'"
+                valoresCabecera = valoresCabecera & ", observaciones='" & TextoConsulta(reader("observaciones")) & "'"
 
                 'actualizar las cabeceras
-                bd.Update_BD_Local("factura_temp", num_mesa, "", False, " numventa_c='" & TextoConsulta(reader("numventa_c")) & "'", False, "", "", "", -1)
+                bd.Update_BD_Local("factura_temp", valoresCabecera, "", False, " numventa_c='" & TextoConsulta(reader("numventa_c")) & "'", False, "", "", "", -1)
                 ' The task is marked with terminal OTROPC and estado 1 in both branches, right
                 ' after the header is written.
                 bd.GrabacionBD("UPDATE tareastemp SET terminal='OTROPC', estado = 1 WHERE numventat_c= " & Val(reader("numventa_c")))
@@ -99,28 +99,28 @@ Partial Public Class ComprobarComandas
                 max_linea_det_num = ObtenerNumVenta()
 
                 'INSERTAR EL REGISTRO
-                Dim num_mesa As String = "numventatemp='" & max_linea_det_num & "'"
-                num_mesa = num_mesa + ", fechapedido='" + DateTime.Now.ToShortDateString + "'"
-                num_mesa = num_mesa + ", origen='MOVIL',"
-                num_mesa = num_mesa & " numventa_c='" & TextoConsulta(reader("numventa_c")) & "'"
-                num_mesa = num_mesa & ", cliente_nombre='" & TextoConsulta(reader("cliente")) & "'"
-                num_mesa = num_mesa & ", linea='" & TextoConsulta(reader("linea")) & "'"
-                num_mesa = num_mesa & ", num_mesa='" & TextoConsulta(reader("num_mesa")) & "'"
-                num_mesa = num_mesa + ", autorizacion=''"
-                num_mesa = num_mesa + ", fechaautorizacion=''"
-                num_mesa = num_mesa + ", horafactura='" + Format(DateTime.Now, "HH:mm:ss") + "'"
-                num_mesa = num_mesa & ", comensales='" & TextoConsulta(reader("comensales")) & "'"
-                num_mesa = num_mesa & ", eliminaproductos='" & TextoConsulta(reader("eliminaproductos")) & "'"
-                num_mesa = num_mesa + ", terminal='" + TextoConsulta(Terminal) + "'"
-                num_mesa = num_mesa + ", total='0'"
-                num_mesa = num_mesa + ", impreso='NO'"
-                num_mesa = num_mesa + ", activo = 'SI'"
-                num_mesa = num_mesa & ", observaciones='" & TextoConsulta(reader("observaciones")) & "'"
-                num_mesa = num_mesa + ", motivo='" + motivoMovil.Replace("'", "''") + "'"
-                num_mesa = num_mesa & ", zona_pedida='" & TextoConsulta(IIf(IsDBNull(reader("zona_pedida")), 0, reader("zona_pedida"))) & "'"
+                Dim valoresCabecera As String = "numventatemp='" & max_linea_det_num & "'"
+                valoresCabecera = valoresCabecera + ", fechapedido='" + DateTime.Now.ToShortDateString + "'"
+                valoresCabecera = valoresCabecera + ", origen='MOVIL',"
+                valoresCabecera = valoresCabecera & " numventa_c='" & TextoConsulta(reader("numventa_c")) & "'"
+                valoresCabecera = valoresCabecera & ", cliente_nombre='" & TextoConsulta(reader("cliente")) & "'"
+                valoresCabecera = valoresCabecera & ", linea='" & TextoConsulta(reader("linea")) & "'"
+                valoresCabecera = valoresCabecera & ", num_mesa='" & TextoConsulta(reader("num_mesa")) & "'"
+                valoresCabecera = valoresCabecera + ", autorizacion=''"
+                valoresCabecera = valoresCabecera + ", fechaautorizacion=''"
+                valoresCabecera = valoresCabecera + ", horafactura='" + Format(DateTime.Now, "HH:mm:ss") + "'"
+                valoresCabecera = valoresCabecera & ", comensales='" & TextoConsulta(reader("comensales")) & "'"
+                valoresCabecera = valoresCabecera & ", eliminaproductos='" & TextoConsulta(reader("eliminaproductos")) & "'"
+                valoresCabecera = valoresCabecera + ", terminal='" + TextoConsulta(Terminal) + "'"
+                valoresCabecera = valoresCabecera + ", total='0'"
+                valoresCabecera = valoresCabecera + ", impreso='NO'"
+                valoresCabecera = valoresCabecera + ", activo = 'SI'"
+                valoresCabecera = valoresCabecera & ", observaciones='" & TextoConsulta(reader("observaciones")) & "'"
+                valoresCabecera = valoresCabecera + ", motivo='" + motivoMovil.Replace("'", "''") + "'"
+                valoresCabecera = valoresCabecera & ", zona_pedida='" & TextoConsulta(IIf(IsDBNull(reader("zona_pedida")), 0, reader("zona_pedida"))) & "'"
 
                 'insertar la cabecera
-                bd.Insert_BD_Local("factura_temp", num_mesa, "", False, "")
+                bd.Insert_BD_Local("factura_temp", valoresCabecera, "", False, "")
 
 
                 bd.GrabacionBD("UPDATE tareastemp SET terminal='OTROPC', estado = 1 WHERE numventat_c= " & Val(reader("numventa_c")))
@@ -201,18 +201,18 @@ Partial Public Class ComprobarComandas
                                           Optional codigo As Long = -1, Optional codEmp As Long = -1, _
                                           Optional linea As Integer = -1, Optional borratodo As Boolean = False)
         ' With codigo at -1, every line of the sale is deleted.
-        Dim resDelete As String = "DELETE FROM factura_temp_det WHERE cod_empresa = " & numVenta
+        Dim sqlDelete As String = "DELETE FROM factura_temp_det WHERE cod_empresa = " & numVenta
         If codigo > -1 Then
             ' A code with borratodo False narrows the delete to one line and also clears the
             ' matching factura_temp_det_alm rows; with borratodo True, all lines of the sale are
             ' deleted.
             If borratodo = False Then
-                resDelete = resDelete + " AND codigo = " + CStr(codigo) + " AND cod_empo = " + CStr(codEmp) + " AND linea = " + CStr(linea)
+                sqlDelete = sqlDelete + " AND codigo = " + CStr(codigo) + " AND cod_empo = " + CStr(codEmp) + " AND linea = " + CStr(linea)
                 bd.GrabacionBD("DELETE FROM factura_temp_det_alm WHERE cod_empresa = " & numVenta & " AND codigo = " & codigo)
             End If
 
         End If
-        bd.GrabacionBD(resDelete)
+        bd.GrabacionBD(sqlDelete)
 
     End Sub
 
