@@ -40,7 +40,7 @@ Partial Public Class ComprobarComandas
             consulta &= CERRADO & SEPARADOR_VALOR & dr(CERRADO) & SEPARADOR_CAMPOS
             consulta &= FINANCIACION_RRPP & SEPARADOR_VALOR & IIf(dr(FINANCIACION_RRPP) = -1, -1, 0) & SEPARADOR_CAMPOS
             consulta &= FECHA_FINANCIAR & SEPARADOR_VALOR & dr(FECHA_FINANCIAR) & SEPARADOR_CAMPOS
-            consulta &= NOMBRETARJETA & SEPARADOR_VALOR & dr(NOMBRETARJETA) & Comillas_Campos
+            consulta &= NOMBRETARJETA & SEPARADOR_VALOR & dr(NOMBRETARJETA) & SEPARADOR_CAMPOS
             consulta &= NOMBRE_IDENTIFICADOR & SEPARADOR_VALOR & identificador & SEPARADOR_CAMPOS
             consulta &= OBSERVACIONES & SEPARADOR_VALOR & IIf(IsDBNull(dr(OBSERVACIONES)), "", dr(OBSERVACIONES)) & SEPARADOR_CAMPOS
 
@@ -53,7 +53,7 @@ Partial Public Class ComprobarComandas
 
 
     Public Sub GuardarNombreMesa(codMesa As String, nombre As String)
-        bd.Update_BD_Local(CABECERA_FACTURA_TEMP, NOMBRE_MESA & SEPARADOR_VALOR & Replace(nombre, "'", "''") & Comillas_Campos, "", False,
+        bd.Update_BD_Local(CABECERA_FACTURA_TEMP, NOMBRE_MESA & SEPARADOR_VALOR & Replace(nombre, "'", "''") & SEPARADOR_CAMPOS, "", False,
                            NUMMESA & SEPARADOR_VALOR & CLng(codMesa), False, "", "", "", -1)
     End Sub
 
@@ -82,7 +82,7 @@ Partial Public Class ComprobarComandas
                 IDCABECERA = 1
             Else
                 IDCABECERA = CLng(drCabeceras(ID_CABECERA_TEMP))
-                bd.Update_BD_Local(CABECERA_FACTURA_TEMP, NUMFACTURA & SEPARADOR_VALOR & IDCABECERA + 1 & Comillas_Campos, "", False, "", False, "", "", "", -1)
+                bd.Update_BD_Local(CABECERA_FACTURA_TEMP, NUMFACTURA & SEPARADOR_VALOR & IDCABECERA + 1 & SEPARADOR_CAMPOS, "", False, "", False, "", "", "", -1)
             End If
         End If
         drCabeceras.Close()

@@ -9,7 +9,6 @@ Public Module Constantes
     Public Const WHERE As String = " WHERE "
     Public Const SEPARADOR_VALOR As String = "="
     Public Const SEPARADOR_CAMPOS As String = ","
-    Public Const Comillas_Campos As String = ","
 
     Public Const DATOSEMPRESA As String = "DatosEmpresa"
     Public Const NUM_DECIMALES As String = "NumDecimales"
