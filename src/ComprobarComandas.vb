@@ -12,7 +12,7 @@ Partial Public Class ComprobarComandas
     Public preciosSalones As Boolean
 
     ''' <summary>
-    ''' The caller's connection to the restaurant's database, which every job reads.
+    ''' The caller's connection to the restaurant's database, which every method reads.
     ''' </summary>
     Public Sub New(conexion As ConexionNet)
         _cn = conexion
