@@ -69,7 +69,7 @@ Partial Public Class ComprobarComandas
         ' Terminal is used on the next line to build the printer name, so it must be set by this
         ' point.
         ObtenerTerminal()
-        Dim nomimpresora = obtenerImpresora("Comandas_" & Terminal, numCaracteres_ImpTicket)
+        obtenerImpresora("Comandas_" & Terminal, numCaracteres_ImpTicket)
         'Comprobamos si hay que imprimir comandas
         Dim cadenaLinea = "SELECT * FROM LINEAS_PEDIDO_VENTA WHERE NUMVENTA=" & CLng(numVenta).ToString(Globalization.CultureInfo.InvariantCulture)
         Dim dtr_lineas = _cn.ConsultaBD_DataTableReader(cadenaLinea)
