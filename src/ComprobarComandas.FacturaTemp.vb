@@ -21,14 +21,14 @@ Partial Public Class ComprobarComandas
 
     Public Function calcularTotal(numero As String) As Double
         Dim total As Double = 0
-        Dim codselect2 As String = "select linea,total from factura_temp where activo='SI' and numventa_c=" & Val(numero)
-        Dim readerdet2 As DataTableReader = bd.ConsultaBD_DataTableReader(codselect2)
+        Dim selectTotal As String = "select linea,total from factura_temp where activo='SI' and numventa_c=" & Val(numero)
+        Dim readerTotal As DataTableReader = bd.ConsultaBD_DataTableReader(selectTotal)
         Dim totallinea As Double
-        While readerdet2.Read
-            totallinea = IIf(IsDBNull(readerdet2("total")), 0, readerdet2("total"))
+        While readerTotal.Read
+            totallinea = IIf(IsDBNull(readerTotal("total")), 0, readerTotal("total"))
             total = total + totallinea
         End While
-        readerdet2.Close()
+        readerTotal.Close()
 
 
         ' The total is rounded to the configured decimals and converted back to Double; for
@@ -181,15 +181,15 @@ Partial Public Class ComprobarComandas
     ''' The three kitchen tables are cleared by numventatemp2, and their results are not checked.
     ''' </summary>
     Public Sub BorrarEnviosAcocina(bd As ConexionNet, numVenta As Long)
-        Dim delete_comanda2 As String = "DELETE FROM cocina_lineasVendidas where numventatemp2=" & numVenta
-        bd.GrabacionBD(delete_comanda2)
+        Dim delete_comanda As String = "DELETE FROM cocina_lineasVendidas where numventatemp2=" & numVenta
+        bd.GrabacionBD(delete_comanda)
 
-        delete_comanda2 = "DELETE FROM cocina_lineasEliminadas where numventatemp2=" & numVenta
-        bd.GrabacionBD(delete_comanda2)
+        delete_comanda = "DELETE FROM cocina_lineasEliminadas where numventatemp2=" & numVenta
+        bd.GrabacionBD(delete_comanda)
 
 
-        delete_comanda2 = "DELETE FROM cocina_lineasEditadas where numventatemp2=" & numVenta
-        bd.GrabacionBD(delete_comanda2)
+        delete_comanda = "DELETE FROM cocina_lineasEditadas where numventatemp2=" & numVenta
+        bd.GrabacionBD(delete_comanda)
     End Sub
 
 
