@@ -1,11 +1,4 @@
-#Region "Imports"
-
-Imports UtilidadesNet
-#End Region
-
 Partial Public Class ComprobarComandas
-
-    Dim conexionFirebird As ConexionNet
 
     ''' <summary>
     ''' If tabla1 holds maximo 4 for the order, the query yields 5 and this returns 6; with no row
@@ -15,7 +8,7 @@ Partial Public Class ComprobarComandas
         Dim num As Integer = 1
         Dim sql As String = "select maximo +1 as maximo from tabla1 where numpedido=" & numpedido
         Dim dtrEnvioCocina As DataTableReader
-        dtrEnvioCocina = conexionFirebird.ConsultaBD_DataTableReader(sql)
+        dtrEnvioCocina = bd.ConsultaBD_DataTableReader(sql)
         If dtrEnvioCocina.Read Then
             If IsDBNull(dtrEnvioCocina("maximo")) = False Then
                 num = dtrEnvioCocina("maximo") + 1
@@ -33,7 +26,7 @@ Partial Public Class ComprobarComandas
         ' each is set to 3 afterwards so it is not picked again.
         Dim sql As String = "select P.CODIGO, P.FECHA,P.NUMPEDIDO, P.CAMARERO,P.MESA,P.CODIGOSALON, S.NOMBRE as SALON from PEDIDOS P inner join TPV_DATOSGLOBALES D ON P.CODIGOSALON=D.CODSALON inner join salones S ON P.CODIGOSALON=S.CODIGO where P.descuadre=2"
         Dim dtrDatosPedido As DataTableReader
-        dtrDatosPedido = conexionFirebird.ConsultaBD_DataTableReader(sql)
+        dtrDatosPedido = bd.ConsultaBD_DataTableReader(sql)
         While dtrDatosPedido.Read
             Dim codigoPedido As String = dtrDatosPedido("CODIGO")
             Dim numPedido As String = dtrDatosPedido("NUMPEDIDO")
@@ -47,7 +40,7 @@ Partial Public Class ComprobarComandas
                 ImprimirPedido(codigoPedido, numdecimales, numPedido, numMesa, nombreSalon, numcamarero)
             End If
             'Actualizamos el pedido y ponemos la columna descuadre=3 para indicar que ya se ha imprimido
-            conexionFirebird.Update_BD_Local("Pedidos", "DESCUADRE=3", "", False, "WHERE CODIGO=" & dtrDatosPedido("CODIGO"), False, "", "", "", -1)
+            bd.Update_BD_Local("Pedidos", "DESCUADRE=3", "", False, "WHERE CODIGO=" & dtrDatosPedido("CODIGO"), False, "", "", "", -1)
         End While
         dtrDatosPedido.Close()
 
@@ -57,7 +50,7 @@ Partial Public Class ComprobarComandas
         Dim resultado As String = ""
         Dim consultaMesa As String = "select NUMPEDIDO from PEDIDOS where CODIGO=" & codigo
         Dim dtrMesa As DataTableReader
-        dtrMesa = conexionFirebird.ConsultaBD_DataTableReader(consultaMesa)
+        dtrMesa = bd.ConsultaBD_DataTableReader(consultaMesa)
         If dtrMesa.Read Then
             If IsDBNull(dtrMesa("NUMPEDIDO")) = False Then
                 resultado = dtrMesa("NUMPEDIDO")
@@ -70,7 +63,7 @@ Partial Public Class ComprobarComandas
         Dim resultado As String = "Salon"
         Dim consultaSalon As String = "select NOMBRE from SALONES where CODIGO=" & codigo
         Dim dtrSalon As DataTableReader
-        dtrSalon = conexionFirebird.ConsultaBD_DataTableReader(consultaSalon)
+        dtrSalon = bd.ConsultaBD_DataTableReader(consultaSalon)
         If dtrSalon.Read Then
             If IsDBNull(dtrSalon("NOMBRE")) = False Then
                 resultado = dtrSalon("NOMBRE")

@@ -2,9 +2,6 @@ Imports UtilidadesNet
 Imports DisenoTicket
 Partial Public Class ComprobarComandas
 
-    ''variable de conexion ya que se insertara en tabla envio cocina
-    Private _cn As ConexionNet
-
     Public Terminal As String
     Public numCaracteres_ImpTicket As String
 
@@ -15,8 +12,6 @@ Partial Public Class ComprobarComandas
     ''' The caller's connection to the restaurant's database, which every method reads.
     ''' </summary>
     Public Sub New(conexion As ConexionNet)
-        _cn = conexion
-        conexionFirebird = conexion
         bd = conexion
     End Sub
 
@@ -31,7 +26,7 @@ Partial Public Class ComprobarComandas
         Dim cad_totales As String = "SELECT SUM(CANTIDAD*PRECIO) AS TOTBIS, SUM(" & nomtablaLinVenta & ".DUAL1) AS TOTDUAL1, SUM(" & nomtablaLinVenta & ".DUAL2) AS TOTDUAL2, SUM(" & nomtablaLinVenta & ".DUAL3) AS TOTDUAL3, SUM(" & nomtablaLinVenta & ".DUAL4) AS TOTDUAL4 FROM " & nomtablaLinVenta & " WHERE " & campoNumVenta & " = " & NumVentaPD
 
 
-        Dim dtr_Totales As DataTableReader = _cn.ConsultaBD_DataTableReader(cad_totales)
+        Dim dtr_Totales As DataTableReader = bd.ConsultaBD_DataTableReader(cad_totales)
 
         ' SUM over a sale with no lines still returns one row, but its values are null, so each
         ' total falls back to 0.
@@ -45,7 +40,7 @@ Partial Public Class ComprobarComandas
             strvalores = strvalores & "TOTDUAL2 =" & IIf(IsDBNull(dtr_Totales.Item("TOTDUAL2")), 0, dtr_Totales.Item("TOTDUAL2")) & ","
             strvalores = strvalores & "TOTDUAL3 =" & IIf(IsDBNull(dtr_Totales.Item("TOTDUAL3")), 0, dtr_Totales.Item("TOTDUAL3")) & ","
 
-            _cn.Update_BD_Local("PEDIDOS_VENTAS", strvalores, "", False, "WHERE NUMVENTA = " & NumVentaPD, False, "", "", "", -1)
+            bd.Update_BD_Local("PEDIDOS_VENTAS", strvalores, "", False, "WHERE NUMVENTA = " & NumVentaPD, False, "", "", "", -1)
 
         Else
 
@@ -57,7 +52,7 @@ Partial Public Class ComprobarComandas
             strvalores = strvalores & "TOTDUAL2 =" & 0 & ","
             strvalores = strvalores & "TOTDUAL3 =" & 0 & ","
 
-            _cn.Update_BD_Local("PEDIDOS_VENTAS", strvalores, "", False, "WHERE NUMVENTA = " & NumVentaPD, False, "", "", "", -1)
+            bd.Update_BD_Local("PEDIDOS_VENTAS", strvalores, "", False, "WHERE NUMVENTA = " & NumVentaPD, False, "", "", "", -1)
 
         End If
 
@@ -72,7 +67,7 @@ Partial Public Class ComprobarComandas
         obtenerImpresora("Comandas_" & Terminal, numCaracteres_ImpTicket)
         'Comprobamos si hay que imprimir comandas
         Dim cadenaLinea = "SELECT * FROM LINEAS_PEDIDO_VENTA WHERE NUMVENTA=" & CLng(numVenta).ToString(Globalization.CultureInfo.InvariantCulture)
-        Dim dtr_lineas = _cn.ConsultaBD_DataTableReader(cadenaLinea)
+        Dim dtr_lineas = bd.ConsultaBD_DataTableReader(cadenaLinea)
 
         While dtr_lineas.Read
             ' Lines with no station name or no keyboard code are neither printed nor sent.
@@ -82,7 +77,7 @@ Partial Public Class ComprobarComandas
                 ' all others are printed. An empty station name does neither.
                 If nomdependiente.Length > 0 AndAlso Not LCase(nomdependiente).Contains("barra") Then
                     'Imprimir por pedido
-                    Dim it As New Imprimir(_cn, idterminal, numDecimales)
+                    Dim it As New Imprimir(bd, idterminal, numDecimales)
                     it.imprimirEnvioCocina(numCaracteres_ImpTicket, numVenta, numDecimales, dtr_lineas.Item("NOMDEPENDIENTE"), dtr_lineas.Item("CODTECLADO"), dtr_lineas.Item("NOMZONA"), codMesa, nomMesa, nomSalon, nomEmpleado)
                 ElseIf nomdependiente.Length > 0 AndAlso LCase(nomdependiente).Contains("barra") Then
                     'Enviar a la BBDD para que lo lea el visualizador de Cocina
@@ -107,7 +102,7 @@ Partial Public Class ComprobarComandas
         ' Only bar lines of this sale with the given keyboard code are read, joined to the header
         ' so the table can be copied into the send.
         Dim cadenaSELECT As String = "SELECT " & nomtablaCabVenta & ".MESA, " & nomtablaLinVenta & ".ID, " & nomtablaLinVenta & ".CANTIDAD, " & nomtablaLinVenta & ".CantidadEnviada, " & nomtablaLinVenta & ".NOMZONA, " & nomtablaLinVenta & ".EMPLEADO, " & nomtablaLinVenta & ".ESTADO FROM " & nomtablaCabVenta & ", " & nomtablaLinVenta & " WHERE " & campoNumVentaLin & " = " & nomtablaCabVenta & ".NUMVENTA AND " & campoNumVentaLin & " = " & numventa & " AND " & nomtablaLinVenta & ".NOMDEPENDIENTE LIKE '%barra%' AND CODTECLADO = " & codzona
-        dr_envio = _cn.ConsultaBD_DataTableReader(cadenaSELECT)
+        dr_envio = bd.ConsultaBD_DataTableReader(cadenaSELECT)
 
         While dr_envio.Read
             ' Pending quantity is what was ordered minus what was already sent, e.g. 5 ordered
@@ -135,17 +130,17 @@ Partial Public Class ComprobarComandas
                     stInsertEnvioCocina = stInsertEnvioCocina & "ORDEN =" & obtenerIndiceEnvioCocina(numventa) & ","
                     stInsertEnvioCocina &= "VISTO =0"
 
-                    _cn.Insert_BD_Local("ENVIO_COCINA", stInsertEnvioCocina, "", False, "")
+                    bd.Insert_BD_Local("ENVIO_COCINA", stInsertEnvioCocina, "", False, "")
                 End If
 
                 ' CantidadEnviada is set to the full CANTIDAD, not increased by res. A repeated
                 ' call for the same zone then finds nothing pending, which is why ImprimirPedido
                 ' can call this once per bar line without duplicating sends.
-                _cn.Update_BD_Local("LINEAS_PEDIDO_VENTA", "CantidadEnviada = " & dr_envio.Item("CANTIDAD") & ",", "", False, "WHERE NUMVENTA=" & numventa & " AND ID='" & dr_envio.Item("ID") & "'", False, "", "", "", -1)
+                bd.Update_BD_Local("LINEAS_PEDIDO_VENTA", "CantidadEnviada = " & dr_envio.Item("CANTIDAD") & ",", "", False, "WHERE NUMVENTA=" & numventa & " AND ID='" & dr_envio.Item("ID") & "'", False, "", "", "", -1)
                 ' The tracking row stores only the delta (res), not the total. Zone names have
                 ' single quotes doubled because they are spliced into the SQL text.
                 Dim insertcantidadenviada As String = "INSERT INTO SEGUIMIENTO_ENVIOS_COCINA (ID_ENVIO,NOMZONA_LINEA,NOMZONA,CANTIDAD_ENVIADA,NUMVENTA,ID_LINEA,CODZONA) VALUES (" & indiceenviococina & ",'" & Replace(lineaZona, "'", "''") & "','" & Replace(nomzona, "'", "''") & "'," & res & "," & numventa & "," & dr_envio.Item("ID") & "," & codzona & ")"
-                _cn.GrabacionBD(insertcantidadenviada)
+                bd.GrabacionBD(insertcantidadenviada)
                 indice = indice + 1
             End If
         End While
@@ -154,10 +149,10 @@ Partial Public Class ComprobarComandas
         'Actualizamos cantidades enviadas
         Dim cadenaActualizarCantidadEnviada As String = "SELECT ID FROM SEGUIMIENTO_ENVIOS_COCINA WHERE NUMVENTA=" & numventa & " AND ID_ENVIO=" & indiceenviococina & " ORDER BY ID"
 
-        dr_envio = _cn.ConsultaBD_DataTableReader(cadenaActualizarCantidadEnviada)
+        dr_envio = bd.ConsultaBD_DataTableReader(cadenaActualizarCantidadEnviada)
 
         While dr_envio.Read
-            _cn.Update_BD_Local("SEGUIMIENTO_ENVIOS_COCINA", "ENVIADO=" & indiceenviococina & ",", "", False, "WHERE NUMVENTA = " & numventa & " AND ID_ENVIO=" & indiceenviococina & " AND ENVIADO IS NULL", False, "", "", "", -1)
+            bd.Update_BD_Local("SEGUIMIENTO_ENVIOS_COCINA", "ENVIADO=" & indiceenviococina & ",", "", False, "WHERE NUMVENTA = " & numventa & " AND ID_ENVIO=" & indiceenviococina & " AND ENVIADO IS NULL", False, "", "", "", -1)
         End While
         dr_envio.Close()
     End Sub
@@ -167,7 +162,7 @@ Partial Public Class ComprobarComandas
 
         Dim dtrOrden As DataTableReader
         Dim cadLinea As String = "SELECT MAX(ENVIADO) as Orden from SEGUIMIENTO_ENVIOS_COCINA WHERE NUMVENTA=" & numpedido
-        dtrOrden = _cn.ConsultaBD_DataTableReader(cadLinea)
+        dtrOrden = bd.ConsultaBD_DataTableReader(cadLinea)
         If dtrOrden.Read Then
             If Not IsDBNull(dtrOrden.Item("Orden")) Then
                 ' The next order number is the highest ENVIADO so far plus one, e.g. 3 becomes 4.
