@@ -7,13 +7,6 @@ Partial Public Class ComprobarComandas
         Do While readerDetalle.Read = True
             Dim numTicket As Long = obtenernumventaCabecera(codMesa)
             Dim sql As String = "SELECT * FROM articulo WHERE codart = '" & readerDetalle.Item("codart").ToString.Replace("'", "''") & "' and numvta = " & numTicket & " and Codart='" & readerDetalle.Item("codart").ToString.Replace("'", "''") & "'"
-
-            If preciosSalones = True Then
-                Dim precioSalon As Double = ObtenerPrecioSalon(readerDetalle.Item("codart"), codSalon)
-                If precioSalon > -1 Then
-                    sql = "SELECT * FROM articulo WHERE codart = '" & readerDetalle.Item("codart").ToString.Replace("'", "''") & "' and numvta = " & numTicket & " and Codart='" & readerDetalle.Item("codart").ToString.Replace("'", "''") & "'"
-                End If
-            End If
             tableReaderTemp = bd.ConsultaBD_DataTableReader(sql)
             If tableReaderTemp.Read = True Then
                 Dim strUpdate As String
