@@ -17,7 +17,7 @@ Public Class ComprobarComandas
 
         Dim dr As DataTableReader = bd.ConsultaBD_DataTableReader(sql)
         While dr.Read
-            script = "insert into DetallesComandasTablet set idComandaAndroid='" & TextoSql(dr("relacionComanda")) & "', "
+            script = "insert into DetallesComandasTablet set idComandaAndroid='" & TextoConsulta(dr("relacionComanda")) & "', "
             script = script & "idcomanda='" & dr("numComanda") & "', "
             script = script & "cod='" & dr("cod") & "', "
             script = script & "Codemp='" & dr("Codemp") & "', "
@@ -27,31 +27,24 @@ Public Class ComprobarComandas
             script = script & "numfactura='" & dr("numfactura") & "', "
             script = script & "servido='" & IIf(dr("servido") = -1, -1, 0) & "', "
             script = script & "impreso='" & IIf(dr("impreso") = -1, -1, 0) & "', "
-            script = script & "comentarios='" & IIf(IsDBNull(dr("comentarios")), "", TextoSql(dr("comentarios"))) & "', "
-            script = script & "camarero='" & TextoSql(dr("camarero")) & "', "
-            script = script & "mesa='" & TextoSql(dr("mesa")) & "', "
-            script = script & "descripcion='" & TextoSql(dr("descripcion")) & "', "
+            script = script & "comentarios='" & IIf(IsDBNull(dr("comentarios")), "", TextoConsulta(dr("comentarios"))) & "', "
+            script = script & "camarero='" & TextoConsulta(dr("camarero")) & "', "
+            script = script & "mesa='" & TextoConsulta(dr("mesa")) & "', "
+            script = script & "descripcion='" & TextoConsulta(dr("descripcion")) & "', "
             script = script & "TS='" & dr("fechahora") & "', "
             script &= "Added='1', "
             script = script & "Fecha='" & Now.ToShortDateString() & "', "
             script = script & "Hora='" & Now.ToShortTimeString() & "', "
-            script = script & "Identificador='" & TextoSql(dr("Identificador")) & "', "
+            script = script & "Identificador='" & TextoConsulta(dr("Identificador")) & "', "
             script &= "Sincronizado='0'"
 
             ' Each row is only queued here with Sincronizado='0'. The sync step applies it later.
-            bd.Insert_BD_Local("ScriptDatosPorSincronizar", "Script='" & TextoSql(script) & "'", "", False, "")
+            bd.Insert_BD_Local("ScriptDatosPorSincronizar", "Script='" & TextoConsulta(script) & "'", "", False, "")
         End While
 
         dr.Close()
 
     End Sub
-
-    ''' <summary>
-    ''' Doubles single quotes so the value can sit inside a quoted SQL literal.
-    ''' </summary>
-    Private Shared Function TextoSql(valor As Object) As String
-        Return Replace(Convert.ToString(valor), "'", "''")
-    End Function
 
     Public Function AsignarDiaVenta(bd As ConexionNet, identificador As String) As Date
 
